@@ -79,10 +79,10 @@ Public Class ConfigurazioniSoftware
     ''' <summary>
     ''' Walks Contenitore (Nothing for the whole form) and its panels. Each MyLabel and MyButton
     ''' gets its text, and each toolbar button its tooltip, from DescrizioniInLingua; each MyTextBox
-    ''' gets the standard width, 200 scaled by the width factor. Then the
-    ''' grid: a control with a PosizioneColonna takes the Left of that column, the same in a panel
-    ''' as on the form once the panel stands on column 1; the controls with a PosizioneRiga go in
-    ''' rows below the toolbar. The others are left where they are.
+    ''' gets the standard width, 200 scaled by the width factor. Then the grid: a control with a
+    ''' PosizioneColonna takes the Left of that column, the same in a panel as on the form once the
+    ''' panel stands on column 1; the controls with a PosizioneRiga go in rows below the toolbar.
+    ''' The others are left where they are.
     ''' </summary>
     Public Sub ConfigurazioneStandardOggetti(ByVal frm As Form, ByVal Contenitore As Control)
         If Contenitore Is Nothing Then Contenitore = frm
