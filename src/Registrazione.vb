@@ -326,7 +326,7 @@ Partial Public Class Registrazione
         With txtMail
             .PosizioneRiga = lblMail.PosizioneRiga
             .PosizioneColonna = txtIndirizzo.PosizioneColonna
-            .IndiceMsg = 110 'L'inserimento dell'e-mail è obbligatorio, controllare.
+            .IndiceMsg = 110 'L'inserimento di un'e-mail valida è obbligatorio, controllare.
             .Text = ConfigurazioniSoftware.CurrentUser.mail
             .Definisci_MaxLenght(50)
         End With
@@ -629,7 +629,11 @@ Partial Public Class Registrazione
             End If
         End If
 
-        Regex.IsMatch(txtMail.Text.Trim, "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$")
+        If txtMail.Text.Trim.Length > 0 AndAlso Not Regex.IsMatch(txtMail.Text.Trim, "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,}|[0-9]{1,3})(\]?)$") Then
+            txtMail.Focus()
+            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(110), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
 
         ' Every early exit after this point restores the default cursor before showing its
         ' message.

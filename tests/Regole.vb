@@ -14,6 +14,7 @@ Public Class Regole
     <InlineData("ITALIANO", "txtCognome=;txtRagioneSociale=Rossi Srl", 160, "txtPartitaIva")>
     <InlineData("INGLESE", "txtCodiceFiscale=;txtIndirizzo=", 156, "txtIndirizzo")>
     <InlineData("INGLESE", "txtCognome=;txtRagioneSociale=Rossi Srl;txtIndirizzo=", 156, "txtIndirizzo")>
+    <InlineData("ITALIANO", "txtMail=mario.rossi.example", 110, "txtMail")>
     Public Sub InviaSiFermaAlPrimoControlloNonSuperato(ByVal Lingua As String, ByVal Modifiche As String, ByVal Indice As Integer, ByVal Focalizzato As String)
         Impostazioni(Lingua)
         Dim frm = Nuovo()
