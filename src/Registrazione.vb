@@ -810,7 +810,8 @@ Partial Public Class Registrazione
     ''' <summary>
     ''' Asks before saving, with No as the default. The folder dialog starts at the root of the
     ''' drive that holds PercorsoFilesDB. The written page only redirects to the request URL, so
-    ''' opening it in a browser sends the request. An existing file of the same name is overwritten.
+    ''' opening it in a browser sends the request. An existing file of the same name is overwritten;
+    ''' a file that cannot be written is reported with the error's message.
     ''' </summary>
     Private Sub GenerateFileRequest()
         Dim ansRichiediFile As DialogResult = MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(154) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(155), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
@@ -822,7 +823,11 @@ Partial Public Class Registrazione
                 .SelectedPath = IO.Directory.GetDirectoryRoot(ConfigurazioniSoftware.PercorsoFilesDB)
                 .ShowNewFolderButton = True
                 If .ShowDialog = Windows.Forms.DialogResult.OK Then
-                    File.WriteAllText(.SelectedPath & "\quasavanRequest.html", "<html><head><script>location.href='" & ActivationRequestsPage() & "';</script></head><body></body></html>")
+                    Try
+                        File.WriteAllText(Path.Combine(.SelectedPath, "quasavanRequest.html"), "<html><head><script>location.href='" & ActivationRequestsPage() & "';</script></head><body></body></html>")
+                    Catch ex As Exception
+                        MessageBox.Show(ex.Message, ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    End Try
                 End If
             End With
         End If

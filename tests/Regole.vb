@@ -84,6 +84,21 @@ Public Class Regole
     End Sub
 
     <Fact>
+    Public Sub UnFileCheNonSiPuoScrivereEDetto()
+        Dim Cartella As String = Impostazioni("ITALIANO")
+        Dim frm = Nuovo()
+        Dim Cursore As Cursor = Nothing
+        Dim Messaggi = Esegui(frm, DialogResult.Yes, Path.Combine(Cartella, "manca"),
+                              Sub() Compila(frm),
+                              Sub() Campo(frm, "btnInvia").PerformClick(),
+                              Sub() Cursore = frm.Cursor)
+
+        Assert.Equal(2, Messaggi.Count)
+        Assert.Contains("manca", Messaggi.Last)
+        Assert.Same(Cursors.Default, Cursore)
+    End Sub
+
+    <Fact>
     Public Sub UnNuovoAvvioMostraIDatiSalvati()
         Impostazioni("ITALIANO")
         Dim frm = Nuovo()
