@@ -9,7 +9,7 @@ Imports FunzioniComuni
 Public Class ConfigurazioniSoftware
 
     Public ReadOnly CurrentOptions As New Opzioni
-    Public ReadOnly constants As New Costanti
+    Public ReadOnly Constants As New Costanti
     ''' <summary>
     ''' The folder of the user data file; a relative setting is taken from the program's folder.
     ''' </summary>
@@ -30,7 +30,7 @@ Public Class ConfigurazioniSoftware
 
         CurrentOptions.LinguaUtente = Impostazioni("LinguaUtente")
         PercorsoFilesDB = Path.Combine(Cartella, Impostazioni("PercorsoFilesDB"))
-        With constants
+        With Constants
             .Application.NomeSoftware = Impostazioni("NomeSoftware")
             .Application.Versione = If(Assembly.GetEntryAssembly(), Assembly.GetExecutingAssembly()).GetName.Version.ToString
             .Site.WebUrl = Impostazioni("WebUrl")
@@ -92,7 +92,7 @@ Public Class ConfigurazioniSoftware
             If TypeOf ctl Is MyLabel OrElse TypeOf ctl Is MyButton Then
                 ctl.Text = DescrizioniInLingua(CType(ctl, Object).IndiceDescrizione)
             ElseIf TypeOf ctl Is MyTextBox Then
-                ctl.Width = CInt(200 * constants.Screen.Width_FattoreMoltiplicativo)
+                ctl.Width = CInt(200 * Constants.Screen.Width_FattoreMoltiplicativo)
             ElseIf TypeOf ctl Is MyToolBar Then
                 For Each Pulsante As MyToolBarButton In CType(ctl, MyToolBar).Buttons
                     Pulsante.ToolTipText = DescrizioniInLingua(Pulsante.IndiceDescrizione)
@@ -101,7 +101,7 @@ Public Class ConfigurazioniSoftware
         Next
 
         ' Each column is as wide as its widest control, with a gap before the next one.
-        Dim Spazio As Integer = CInt(15 * constants.Screen.Width_FattoreMoltiplicativo)
+        Dim Spazio As Integer = CInt(15 * Constants.Screen.Width_FattoreMoltiplicativo)
         Dim Larghezze As New Dictionary(Of Integer, Integer)
         For Each ctl As Control In Oggetti
             Dim Colonna As Integer = ColonnaDi(ctl)
@@ -129,7 +129,7 @@ Public Class ConfigurazioniSoftware
             For Each ctl As Control In Riga.Gruppo
                 ctl.Top = Alto + (Altezza - ctl.Height) \ 2
             Next
-            Alto += Altezza + CInt(5 * constants.Screen.Height_FattoreMoltiplicativo)
+            Alto += Altezza + CInt(5 * Constants.Screen.Height_FattoreMoltiplicativo)
         Next
     End Sub
 
@@ -164,7 +164,7 @@ Public Class ConfigurazioniSoftware
         Try
             Process.Start(Pagina)
         Catch ex As Exception
-            MessageBox.Show(DescrizioniInLingua(constants.Messages.Connessione) & Environment.NewLine & Pagina, DescrizioniInLingua(constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(DescrizioniInLingua(Constants.Messages.Connessione) & Environment.NewLine & Pagina, DescrizioniInLingua(Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 

@@ -80,7 +80,7 @@ Partial Public Class Registrazione
         ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
 
         ' The title is two localized strings followed by the application version in parentheses.
-        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(19) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.constants.Application.Versione & ")"
+        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(19) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
         With tlbStandard
             .Buttons.Add(tlbBtnHelp)
@@ -355,49 +355,49 @@ Partial Public Class Registrazione
         ' font is scaled by the height factor, for example 14 × 1.25 = 17.5 pt.
         With lblSito
             .AutoSize = False
-            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
-            .Width = CInt(200 * ConfigurazioniSoftware.constants.Screen.Width_FattoreMoltiplicativo)
-            .Height = CInt(.Height * ConfigurazioniSoftware.constants.Screen.Height_FattoreMoltiplicativo)
+            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
+            .Width = CInt(200 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
+            .Height = CInt(.Height * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
             .IndiceDescrizione = 33
         End With
         Me.Controls.Add(lblSito)
 
         With txtSito
-            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
+            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
             .ForeColor = Color.Blue
             ' This is only the visible text. The address that is opened is the LinkData set below.
             .Text = "www.quasavan.example"
             .Cursor = Cursors.Hand
             ' Receives the localized connection message. How MyLinkLabel uses it is decided inside
             ' that control.
-            .MsgConnessione = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Connessione)
+            .MsgConnessione = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Connessione)
             ' Italian users get WebUrl with "/it/" appended and everyone else gets the bare
             ' WebUrl. ActivationRequestsPage and the help topic choice make the same language
             ' split.
             If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
-                .Links(0).LinkData = ConfigurazioniSoftware.constants.Site.WebUrl & "/it/"
+                .Links(0).LinkData = ConfigurazioniSoftware.Constants.Site.WebUrl & "/it/"
             Else
-                .Links(0).LinkData = ConfigurazioniSoftware.constants.Site.WebUrl
+                .Links(0).LinkData = ConfigurazioniSoftware.Constants.Site.WebUrl
             End If
         End With
         Me.Controls.Add(txtSito)
 
         With lblSupport
             .AutoSize = False
-            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
-            .Width = CInt(200 * ConfigurazioniSoftware.constants.Screen.Width_FattoreMoltiplicativo)
-            .Height = CInt(.Height * ConfigurazioniSoftware.constants.Screen.Height_FattoreMoltiplicativo)
+            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
+            .Width = CInt(200 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
+            .Height = CInt(.Height * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo)
             .IndiceDescrizione = 34
         End With
         Me.Controls.Add(lblSupport)
 
         With txtSupport
-            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
+            .Font = New Font("Trebuchet MS", 14 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo, FontStyle.Regular, GraphicsUnit.Point)
             .ForeColor = Color.Blue
             .Text = "support@quasavan.example"
             .Cursor = Cursors.Hand
-            .MsgConnessione = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Connessione)
-            .Links(0).LinkData = ConfigurazioniSoftware.constants.Site.WebSupport
+            .MsgConnessione = ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Connessione)
+            .Links(0).LinkData = ConfigurazioniSoftware.Constants.Site.WebSupport
         End With
         Me.Controls.Add(txtSupport)
 
@@ -730,7 +730,7 @@ Partial Public Class Registrazione
         ' Falls back to the offline HTML file when the site does not answer or when the check or
         ' the browser launch throws. Process.Start with a URL opens the default browser.
         Try
-            If Web.WebSiteIsAvailable("http://" & ConfigurazioniSoftware.constants.Site.WebUrl) = False Then
+            If Web.WebSiteIsAvailable("http://" & ConfigurazioniSoftware.Constants.Site.WebUrl) = False Then
                 GenerateFileRequest()
             Else
                 Process.Start(ActivationRequestsPage())
@@ -764,7 +764,7 @@ Partial Public Class Registrazione
         Dim RagioneSociale As String, CodiceFiscaleAzienda As String
         Dim DataInstallazione As Date
 
-        strActivationRequestsPage.Append("http://" & ConfigurazioniSoftware.constants.Site.WebUrl)
+        strActivationRequestsPage.Append("http://" & ConfigurazioniSoftware.Constants.Site.WebUrl)
         If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
             strActivationRequestsPage.Append("/it/Other/quasavanRichieste.aspx?")
         Else
@@ -797,7 +797,7 @@ Partial Public Class Registrazione
             strActivationRequestsPage.Append("&CodiceFiscale=" & CodificaParametro(CodiceFiscaleAzienda))
             strActivationRequestsPage.Append("&PartitaIVA=" & CodificaParametro(.partitaIva))
             strActivationRequestsPage.Append("&Email=" & CodificaParametro(.mail))
-            strActivationRequestsPage.Append("&ProdottoQuasavan=" & CodificaParametro(ConfigurazioniSoftware.constants.Application.NomeSoftware))
+            strActivationRequestsPage.Append("&ProdottoQuasavan=" & CodificaParametro(ConfigurazioniSoftware.Constants.Application.NomeSoftware))
             ' Sends year-month-day-hour-minute-second. Each part after the year is padded by
             ' prefixing "0" and keeping the right two characters, so month 3 gives "03" and minute
             ' 45 gives "045", then "45".
@@ -814,7 +814,7 @@ Partial Public Class Registrazione
     ''' a file that cannot be written is reported with the error's message.
     ''' </summary>
     Private Sub GenerateFileRequest()
-        Dim ansRichiediFile As DialogResult = MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(154) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(155), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
+        Dim ansRichiediFile As DialogResult = MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(154) & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(155), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
 
         If ansRichiediFile = DialogResult.Yes Then
             Dim BrowserCartella As New FolderBrowserDialog
@@ -826,7 +826,7 @@ Partial Public Class Registrazione
                     Try
                         File.WriteAllText(Path.Combine(.SelectedPath, "quasavanRequest.html"), "<html><head><script>location.href='" & ActivationRequestsPage() & "';</script></head><body></body></html>")
                     Catch ex As Exception
-                        MessageBox.Show(ex.Message, ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        MessageBox.Show(ex.Message, ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End Try
                 End If
             End With
@@ -853,14 +853,14 @@ Partial Public Class Registrazione
             ConfigurazioniSoftware.CurrentUser.License.RegistrationKey = txtRegistrazione.Text
             ConfigurazioniSoftware.CurrentUser.License.Write()
 
-            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(111) & Environment.NewLine & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(112), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(111) & Environment.NewLine & Environment.NewLine & ConfigurazioniSoftware.DescrizioniInLingua(112), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Information)
             ConfigurazioniSoftware.frmAvvio.Dispose()
         Else
             ConfigurazioniSoftware.CurrentUser.IsLicensed = False
 
             ConfigurazioniSoftware.CurrentUser.License.RegistrationKey = String.Empty
 
-            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(ConfigurazioniSoftware.DescrizioniInLingua(113), ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.Messages.Attenzione), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             txtRegistrazione.Text = String.Empty
             txtRegistrazione.Focus()
         End If

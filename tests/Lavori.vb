@@ -11,7 +11,7 @@ Public Class Lavori
         Dim frm = Nuovo()
         Esegui(frm, DialogResult.OK, Nothing)
 
-        Assert.Equal("Registrazione (Versione " & frm.ConfigurazioniSoftware.constants.Application.Versione & ")", frm.Text)
+        Assert.Equal("Registrazione (Versione " & frm.ConfigurazioniSoftware.Constants.Application.Versione & ")", frm.Text)
         Assert.Equal("Cognome", Campo(frm, "lblCognome").Text)
         Assert.Equal("Invia i dati del richiedente", Campo(frm, "btnInvia").Text)
         Assert.Equal("Guida (F1)", Campo(frm, "tlbBtnHelp").ToolTipText)
@@ -60,7 +60,7 @@ Public Class Lavori
         Dim Testi = frm.ConfigurazioniSoftware
         Assert.Equal({Testi.DescrizioniInLingua(154) & Environment.NewLine & Testi.DescrizioniInLingua(155)}, Messaggi)
         Dim Pagina As String = File.ReadAllText(Directory.GetFiles(Cartella, "*.html").Single)
-        Assert.Contains("location.href='http://" & Testi.constants.Site.WebUrl & "/it/Other/", Pagina)
+        Assert.Contains("location.href='http://" & Testi.Constants.Site.WebUrl & "/it/Other/", Pagina)
         Assert.Contains("?RagioneSociale=Rossi%20-%20Mario&Indirizzo=Via%20Roma%201&CAP=00100&Comune=Roma&Provincia=RM&CodiceFiscale=RSSMRA80A01H501U&PartitaIVA=&Email=mario%40rossi.example&", Pagina)
     End Sub
 

@@ -77,7 +77,7 @@ Public Class Regole
                Sub() Campo(frm, "btnInvia").PerformClick())
 
         Dim Pagina As String = File.ReadAllText(Directory.GetFiles(Cartella, "*.html").Single)
-        Assert.Contains("location.href='http://" & frm.ConfigurazioniSoftware.constants.Site.WebUrl & "/Other/", Pagina)
+        Assert.Contains("location.href='http://" & frm.ConfigurazioniSoftware.Constants.Site.WebUrl & "/Other/", Pagina)
         Assert.Contains("?RagioneSociale=Rossi%20%26%20Figli&", Pagina)
         Assert.Contains("&CodiceFiscale=01234567890&PartitaIVA=01234567890&", Pagina)
         Assert.Contains("=Prova%20%26%20Co&DataInstallazione=2026-03-05-07-08-09'", Pagina)
