@@ -103,7 +103,7 @@ Public Class Lavori
                               Sub() Clicca(Campo(frm, "txtSito"), New Point(10, 10)),
                               Sub() Clicca(Campo(frm, "txtSupport"), New Point(10, 10)))
 
-        Dim Connessione As String = frm.ConfigurazioniSoftware.DescrizioniInLingua(11) & Environment.NewLine
+        Dim Connessione As String = frm.ConfigurazioniSoftware.DescrizioniInLingua(frm.ConfigurazioniSoftware.Constants.Messages.Connessione) & Environment.NewLine
         Assert.Equal({Connessione & "127.0.0.1:1/it/", Connessione & "support@localhost"}, Messaggi)
     End Sub
 
