@@ -68,11 +68,16 @@ Module Supporto
     ''' Runs frm with Application.Run and does Passi one by one inside its message loop, then
     ''' closes it. Each message box is answered with Risposta, and the folder dialog with Cartella
     ''' and OK; the texts of the message boxes are returned. A timer does not tick inside its own
-    ''' handler, so the answers come from a second one.
+    ''' handler, so the answers come from a second one. The first step, and the one after a dialog,
+    ''' waits a second, as a user would: on a busy machine Mono loses a click or key sent sooner. Mono
+    ''' can also lose the end of the loop when the form's window goes first, so once the form is
+    ''' disposed the loop is ended without it.
     ''' </summary>
     Function Esegui(ByVal frm As Form, ByVal Risposta As DialogResult, ByVal Cartella As String, ByVal ParamArray Passi() As Action) As List(Of String)
         Dim Messaggi As New List(Of String)
         Dim Prossimo As Integer = 0
+        Dim Attesa As Integer = 5
+        Dim Contesto As New ApplicationContext(frm)
         Dim Risponditore As New Timer With {.Interval = 100}, Esecutore As New Timer With {.Interval = 200}
         AddHandler Risponditore.Tick,
             Sub()
@@ -88,17 +93,26 @@ Module Supporto
             End Sub
         AddHandler Esecutore.Tick,
             Sub()
-                If Dialogo_Aperto() IsNot Nothing Then Return
+                If Dialogo_Aperto() IsNot Nothing Then
+                    Attesa = 5
+                    Return
+                ElseIf Attesa > 0 Then
+                    Attesa -= 1
+                    Return
+                End If
                 Prossimo += 1
                 If Prossimo <= Passi.Length Then
                     Passi(Prossimo - 1)()
                 ElseIf Not frm.IsDisposed Then
                     frm.Close()
+                Else
+                    Contesto.MainForm = Nothing
+                    Contesto.ExitThread()
                 End If
             End Sub
         Risponditore.Start()
         Esecutore.Start()
-        Application.Run(frm)
+        Application.Run(Contesto)
         Risponditore.Dispose()
         Esecutore.Dispose()
         Return Messaggi
