@@ -111,11 +111,15 @@ Public Class Lavori
     Public Sub AnnullaChiudeSenzaSalvare()
         Impostazioni("ITALIANO")
         Dim frm = Nuovo()
+        Dim Chiuso As Boolean
         Esegui(frm, DialogResult.OK, Nothing,
                Sub() Compila(frm),
-               Sub() Campo(frm, "btnAnnulla").PerformClick())
+               Sub()
+                   Campo(frm, "btnAnnulla").PerformClick()
+                   Chiuso = frm.IsDisposed
+               End Sub)
 
-        Assert.True(frm.IsDisposed)
+        Assert.True(Chiuso)
         Assert.False(New ConfigurazioniSoftware().CurrentUser.HasData)
     End Sub
 
