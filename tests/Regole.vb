@@ -6,7 +6,7 @@ Imports Configurazioni
 Public Class Regole
 
     ''' <summary>
-    ''' Compila fills every field; Modifiche then sets some of them ("campo=valore;...").
+    ''' Compila fills every field, then sets those of Modifiche ("campo=valore;...").
     ''' </summary>
     <Theory>
     <InlineData("ITALIANO", "txtCognome=", 104, Nothing)>
@@ -20,12 +20,7 @@ Public Class Regole
         Dim frm = Nuovo()
         Dim Attivo As Control = Nothing
         Dim Messaggi = Esegui(frm, DialogResult.OK, Nothing,
-                              Sub()
-                                  Compila(frm)
-                                  For Each Modifica In Modifiche.Split(";"c)
-                                      Campo(frm, Modifica.Split("="c)(0)).Text = Modifica.Split("="c)(1)
-                                  Next
-                              End Sub,
+                              Sub() Compila(frm, Modifiche.Split(";"c)),
                               Sub() Campo(frm, "btnInvia").PerformClick(),
                               Sub() Attivo = frm.ActiveControl)
 
@@ -68,12 +63,7 @@ Public Class Regole
         Dim frm = Nuovo()
         frm.ConfigurazioniSoftware.CurrentUser.Trial.DataInstallazione = "20260305070809"
         Esegui(frm, DialogResult.Yes, Cartella,
-               Sub()
-                   Compila(frm)
-                   Campo(frm, "txtRagioneSociale").Text = "Rossi & Figli"
-                   Campo(frm, "txtPartitaIva").Text = "01234567890"
-                   Campo(frm, "txtCodiceFiscaleAzienda").Text = "01234567890"
-               End Sub,
+               Sub() Compila(frm, "txtRagioneSociale=Rossi & Figli", "txtPartitaIva=01234567890", "txtCodiceFiscaleAzienda=01234567890"),
                Sub() Campo(frm, "btnInvia").PerformClick())
 
         Dim Pagina As String = File.ReadAllText(Directory.GetFiles(Cartella, "*.html").Single)
@@ -103,10 +93,7 @@ Public Class Regole
         Impostazioni("ITALIANO")
         Dim frm = Nuovo()
         Esegui(frm, DialogResult.No, Nothing,
-               Sub()
-                   Compila(frm)
-                   Campo(frm, "txtNazione").Text = "Svizzera"
-               End Sub,
+               Sub() Compila(frm, "txtNazione=Svizzera"),
                Sub() Campo(frm, "btnInvia").PerformClick())
         Dim Riaperto = Nuovo()
         Esegui(Riaperto, DialogResult.OK, Nothing)

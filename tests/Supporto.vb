@@ -56,10 +56,10 @@ Module Supporto
     End Function
 
     ''' <summary>
-    ''' Types into every field that Invia asks for.
+    ''' Types into every field that Invia asks for, then into each "campo=valore" of Modifiche.
     ''' </summary>
-    Sub Compila(ByVal frm As Registrazione.Registrazione)
-        For Each Valore In {"txtCognome=Rossi", "txtNome=Mario", "txtCodiceFiscale=RSSMRA80A01H501U", "txtIndirizzo=Via Roma 1", "txtCap=00100", "txtCitta=Roma", "txtProvincia=RM", "txtNazione=Italia", "txtMail=mario@rossi.example"}
+    Sub Compila(ByVal frm As Registrazione.Registrazione, ByVal ParamArray Modifiche() As String)
+        For Each Valore In {"txtCognome=Rossi", "txtNome=Mario", "txtCodiceFiscale=RSSMRA80A01H501U", "txtIndirizzo=Via Roma 1", "txtCap=00100", "txtCitta=Roma", "txtProvincia=RM", "txtNazione=Italia", "txtMail=mario@rossi.example"}.Concat(Modifiche)
             Campo(frm, Valore.Split("="c)(0)).Text = Valore.Split("="c)(1)
         Next
     End Sub
